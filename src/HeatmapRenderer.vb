@@ -53,7 +53,7 @@ SingletonHolder36.Apply(InstanceHolder59.Apply(ConfigurationHolder.AppSettings.C
 secondBitmap = BitmapHolder.Image
 End Sub
 ''' <summary>
-''' The scale fraction runs from 0 at maximum to 1 at minimum, so high values sit at the start of
+''' The scale fraction runs from 0 at maximum to 1 at minimum, so high values sit at the end of
 ''' the bands. With minimum 0 and maximum 100, a value of 25 gives (25-100)/(0-100) = 0.75.
 ''' </summary>
 Private Sub SetRainbowColor(value As Single, maximum As Single, minimum As Single)
@@ -446,7 +446,7 @@ End Sub
 ''' Draws one vertical line per position, coloured as a value equal to that position would be. The
 ''' strip therefore runs from the lower bound up to maximum, left to right.
 ''' </summary>
-Public Function DrawLegend(mode As Integer) As Object
+Public Function DrawLegend(mode As Integer) As Image
 Dim canvas As Graphics = InstanceHolder128.Invoke(legendBitmap)
 Dim position As Integer
 Dim maximum As Integer = ConstantTable.GetInt32(5800)

@@ -1,5 +1,6 @@
 Public NotInheritable Class LinearPredictor
     Private NumTaps As Byte
+    Private Const Npts As Integer = 7
     Public SampleCount As Integer
     Private NewArray As Double()
     Private SumSq As Frame()

@@ -21,19 +21,19 @@ Partial Public NotInheritable Class LogViewerForm
         End If
         'UART functions for read & write
         _lastCaptureTime = Now()
-        If Cls_Com.IsOpen Then
+        If _serialPort.IsOpen Then
 
             ' The first byte is the frame length. A frame is only parsed when it equals
             ' FrameCount; otherwise the input buffer is discarded.
-            MaxTemperatureRaw = CUShort(Cls_Com.ReadByte)
+            MaxTemperatureRaw = CUShort(_serialPort.ReadByte)
 
             If MaxTemperatureRaw = FrameCount Then
 
                 ReDim ImageBuffer(MaxTemperatureRaw - ConstantTable.GetInt32(216) + ConstantTable.GetInt32(220) - 1)
 
-                Cls_Com.Read(ImageBuffer, ConstantTable.GetInt32(224), MaxTemperatureRaw)
+                _serialPort.Read(ImageBuffer, ConstantTable.GetInt32(224), MaxTemperatureRaw)
 
-                If RadioButton5.Checked Then
+                If _rs485Radio.Checked Then
 
                     SettingsStore.Checksum = CUShort(SettingsStore.ComputeChecksum(ImageBuffer, CUShort(MaxTemperatureRaw - ConstantTable.GetInt32(228))))
                     ' The received checksum is two bytes near the frame end: the first is shifted
@@ -63,7 +63,7 @@ Partial Public NotInheritable Class LogViewerForm
 
                     End If
 
-                ElseIf RadioButton7.Checked Then
+                ElseIf _uartRadio.Checked Then
 
                     ' In this mode the frame is accepted on three fixed marker bytes instead of a
                     ' checksum.
@@ -94,23 +94,23 @@ Partial Public NotInheritable Class LogViewerForm
                     If _firEnabled Then
                         _layoutManager.ProcessSamples(_calibrationTable)
                     End If
-                    Me.ListView2.BeginUpdate()
-                    Me.ListView2.Items.Clear()
+                    Me._tempListView.BeginUpdate()
+                    Me._tempListView.Items.Clear()
                     _frameWidth = CUShort(ConstantTable.GetInt32(380))
                     Do
                         _selectedItem = New ListViewItem(CStr(_frameWidth))
-                        Me.ListView2.Items.Add(_selectedItem)
+                        Me._tempListView.Items.Add(_selectedItem)
                         _frameHeight = CUShort(ConstantTable.GetInt32(384))
                         ' Items(_frameWidth) must be the row just added, so row numbers must match
                         ' list positions counted from the Clear.
                         Do
-                            Me.ListView2.Items(_frameWidth).SubItems.Add(Format(_calibrationTable(ConstantTable.GetInt32(388) * _frameHeight + _frameWidth), ResourceStrings.GetString(296)).ToString())
+                            Me._tempListView.Items(_frameWidth).SubItems.Add(Format(_calibrationTable(ConstantTable.GetInt32(388) * _frameHeight + _frameWidth), ResourceStrings.GetString(296)).ToString())
                             _frameHeight = CUShort(_frameHeight + ConstantTable.GetInt32(392))
                         Loop While _frameHeight <= ConstantTable.GetInt32(396)
                         _frameWidth = CUShort(_frameWidth + ConstantTable.GetInt32(400))
                     Loop While _frameWidth <= ConstantTable.GetInt32(404)
-                    Me.ListView2.EndUpdate()
-                    PictureBox1.Image = _frameDecoder.CreateBitmap(_calibrationTable, _maxAdjust, _minAdjust, _reverseMode)
+                    Me._tempListView.EndUpdate()
+                    _screenView.Image = _frameDecoder.RenderArrayToBitmap(_calibrationTable, _maxAdjust, _minAdjust, _reverseMode)
 
                     If _laserOn Then
                         Dim logLine As String
@@ -140,40 +140,40 @@ Partial Public NotInheritable Class LogViewerForm
                         logLine = String.Empty
                     End If
 
-                    txt_Read_MC_Pressure.Text = Format(_calibrationTable.Max(), ResourceStrings.GetString(384)).ToString()
-                    txt_Read_MC_Avg_Pressure.Text = Format(_calibrationTable.Average(), ResourceStrings.GetString(384)).ToString()
-                    txt_Read_MC_Pressure_Std.Text = Format(_calibrationTable.Min(), ResourceStrings.GetString(384)).ToString()
+                    _maxLabel.Text = Format(_calibrationTable.Max(), ResourceStrings.GetString(384)).ToString()
+                    _avgLabel.Text = Format(_calibrationTable.Average(), ResourceStrings.GetString(384)).ToString()
+                    _minLabel.Text = Format(_calibrationTable.Min(), ResourceStrings.GetString(384)).ToString()
 
                 Else
                     ' Clearing the input lets the next read start at a fresh frame instead of
                     ' leftover bytes.
-                    Cls_Com.DiscardInBuffer()
+                    _serialPort.DiscardInBuffer()
                 End If
 
             Else
-                Cls_Com.DiscardInBuffer()
+                _serialPort.DiscardInBuffer()
             End If
 
         End If
 
         ' After each pass the next request is sent, so the device keeps being polled.
-        If Cls_Com.IsOpen Then
+        If _serialPort.IsOpen Then
             If _offsetLevel = 0 Then
-                If RadioButton5.Checked Then
+                If _rs485Radio.Checked Then
 
                     SettingsStore.SendRequest(FilterMode, SettingsStore.PrimaryRegister, CUShort(ConstantTable.GetInt32(468)), CUShort(ConstantTable.GetInt32(472)))
 
-                ElseIf RadioButton7.Checked Then
+                ElseIf _uartRadio.Checked Then
                     SendCommand(CByte(ConstantTable.GetInt32(476)), CByte(ConstantTable.GetInt32(480)))
                 End If
 
             Else
                 _offsetLevel = CByte(ConstantTable.GetInt32(484))
-                If RadioButton5.Checked Then
+                If _rs485Radio.Checked Then
 
                     SettingsStore.SendRequest(FilterMode, SettingsStore.SecondaryRegister, CUShort(ConstantTable.GetInt32(488)), CUShort(ConstantTable.GetInt32(492)))
 
-                ElseIf RadioButton7.Checked Then
+                ElseIf _uartRadio.Checked Then
                     SendCommand(CByte(ConstantTable.GetInt32(496)), CByte(ConstantTable.GetInt32(500)))
                 End If
             End If

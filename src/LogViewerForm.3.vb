@@ -22,11 +22,11 @@ Partial Public NotInheritable Class LogViewerForm
         End Try
         Try
             For Each portName As String In IO.Ports.SerialPort.GetPortNames()
-                PortComboBox.Items.Add(portName)
+                _comPortComboBox.Items.Add(portName)
             Next
             ' With no serial ports found, this index is out of range. The exception is caught and
             ' the message below is shown instead.
-            PortComboBox.SelectedIndex = ConstantTable.GetValue(516)
+            _comPortComboBox.SelectedIndex = ConstantTable.GetValue(516)
         Catch Ex As Exception
             MessageBox.Show(ResourceStrings.RM(416))
         End Try
@@ -37,33 +37,33 @@ Partial Public NotInheritable Class LogViewerForm
         _pollTimer.Change(ConstantTable.GetValue(528), ConstantTable.GetValue(532))
         ' Add the datacolumns to the listview
         ' -------------------------------------------------------------------------
-        Dim LT = Datalist.GetType()
+        Dim LT = _tempListView.GetType()
         Dim LPI = ResourceStrings.RM(511)
         Dim LBF = ConstantTable.GetValue(536)
-        Dim LINV = Me.Datalist
+        Dim LINV = Me._tempListView
         Dim LPARM(ConstantTable.GetValue(540) - 1) As Object
         LPARM(ConstantTable.GetValue(544)) = ConstantTable.GetValue(548) <> 0
         ' This sets a list view member through reflection. Its name and binding flags are read at
         ' runtime. This call is outside any Try, so a MissingMemberException here ends the load
         ' handler before the columns are added.
         Dim LPARMT = LT.InvokeMember(LPI, CType(LBF, BindingFlags), Nothing, LINV, LPARM)
-        Dim CH167 = Datalist.Columns.Add(ResourceStrings.RM(540), ConstantTable.GetValue(552), CType(ConstantTable.GetValue(556), HorizontalAlignment))
-        Dim CH167b = Datalist.Columns.Add(ResourceStrings.RM(545), ConstantTable.GetValue(560), CType(ConstantTable.GetValue(564), HorizontalAlignment))
-        Dim CH167c = Datalist.Columns.Add(ResourceStrings.RM(548), ConstantTable.GetValue(568), CType(ConstantTable.GetValue(572), HorizontalAlignment))
-        Dim CH167e = Datalist.Columns.Add(ResourceStrings.RM(551), ConstantTable.GetValue(576), CType(ConstantTable.GetValue(580), HorizontalAlignment))
-        Dim CH167f = Datalist.Columns.Add(ResourceStrings.RM(554), ConstantTable.GetValue(584), CType(ConstantTable.GetValue(588), HorizontalAlignment))
-        Dim CH167g = Datalist.Columns.Add(ResourceStrings.RM(557), ConstantTable.GetValue(592), CType(ConstantTable.GetValue(596), HorizontalAlignment))
-        Dim CH167h = Datalist.Columns.Add(ResourceStrings.RM(560), ConstantTable.GetValue(600), CType(ConstantTable.GetValue(604), HorizontalAlignment))
-        Dim CH167i = Datalist.Columns.Add(ResourceStrings.RM(563), ConstantTable.GetValue(608), CType(ConstantTable.GetValue(612), HorizontalAlignment))
-        Dim CH167j = Datalist.Columns.Add(ResourceStrings.RM(566), ConstantTable.GetValue(616), CType(ConstantTable.GetValue(620), HorizontalAlignment))
-        Dim CH167k = Datalist.Columns.Add(ResourceStrings.RM(569), ConstantTable.GetValue(624), CType(ConstantTable.GetValue(628), HorizontalAlignment))
-        Dim CH167l = Datalist.Columns.Add(ResourceStrings.RM(572), ConstantTable.GetValue(632), CType(ConstantTable.GetValue(636), HorizontalAlignment))
-        Dim CH167m = Datalist.Columns.Add(ResourceStrings.RM(575), ConstantTable.GetValue(640), CType(ConstantTable.GetValue(644), HorizontalAlignment))
-        Dim CH167n = Datalist.Columns.Add(ResourceStrings.RM(580), ConstantTable.GetValue(648), CType(ConstantTable.GetValue(652), HorizontalAlignment))
-        Dim CH167o = Datalist.Columns.Add(ResourceStrings.RM(585), ConstantTable.GetValue(656), CType(ConstantTable.GetValue(660), HorizontalAlignment))
-        Dim CH167p = Datalist.Columns.Add(ResourceStrings.RM(590), ConstantTable.GetValue(664), CType(ConstantTable.GetValue(668), HorizontalAlignment))
-        Dim CH167q = Datalist.Columns.Add(ResourceStrings.RM(595), ConstantTable.GetValue(672), CType(ConstantTable.GetValue(676), HorizontalAlignment))
-        Dim CH167r = Datalist.Columns.Add(ResourceStrings.RM(600), ConstantTable.GetValue(680), CType(ConstantTable.GetValue(684), HorizontalAlignment))
+        Dim CH167 = _tempListView.Columns.Add(ResourceStrings.RM(540), ConstantTable.GetValue(552), CType(ConstantTable.GetValue(556), HorizontalAlignment))
+        Dim CH167b = _tempListView.Columns.Add(ResourceStrings.RM(545), ConstantTable.GetValue(560), CType(ConstantTable.GetValue(564), HorizontalAlignment))
+        Dim CH167c = _tempListView.Columns.Add(ResourceStrings.RM(548), ConstantTable.GetValue(568), CType(ConstantTable.GetValue(572), HorizontalAlignment))
+        Dim CH167e = _tempListView.Columns.Add(ResourceStrings.RM(551), ConstantTable.GetValue(576), CType(ConstantTable.GetValue(580), HorizontalAlignment))
+        Dim CH167f = _tempListView.Columns.Add(ResourceStrings.RM(554), ConstantTable.GetValue(584), CType(ConstantTable.GetValue(588), HorizontalAlignment))
+        Dim CH167g = _tempListView.Columns.Add(ResourceStrings.RM(557), ConstantTable.GetValue(592), CType(ConstantTable.GetValue(596), HorizontalAlignment))
+        Dim CH167h = _tempListView.Columns.Add(ResourceStrings.RM(560), ConstantTable.GetValue(600), CType(ConstantTable.GetValue(604), HorizontalAlignment))
+        Dim CH167i = _tempListView.Columns.Add(ResourceStrings.RM(563), ConstantTable.GetValue(608), CType(ConstantTable.GetValue(612), HorizontalAlignment))
+        Dim CH167j = _tempListView.Columns.Add(ResourceStrings.RM(566), ConstantTable.GetValue(616), CType(ConstantTable.GetValue(620), HorizontalAlignment))
+        Dim CH167k = _tempListView.Columns.Add(ResourceStrings.RM(569), ConstantTable.GetValue(624), CType(ConstantTable.GetValue(628), HorizontalAlignment))
+        Dim CH167l = _tempListView.Columns.Add(ResourceStrings.RM(572), ConstantTable.GetValue(632), CType(ConstantTable.GetValue(636), HorizontalAlignment))
+        Dim CH167m = _tempListView.Columns.Add(ResourceStrings.RM(575), ConstantTable.GetValue(640), CType(ConstantTable.GetValue(644), HorizontalAlignment))
+        Dim CH167n = _tempListView.Columns.Add(ResourceStrings.RM(580), ConstantTable.GetValue(648), CType(ConstantTable.GetValue(652), HorizontalAlignment))
+        Dim CH167o = _tempListView.Columns.Add(ResourceStrings.RM(585), ConstantTable.GetValue(656), CType(ConstantTable.GetValue(660), HorizontalAlignment))
+        Dim CH167p = _tempListView.Columns.Add(ResourceStrings.RM(590), ConstantTable.GetValue(664), CType(ConstantTable.GetValue(668), HorizontalAlignment))
+        Dim CH167q = _tempListView.Columns.Add(ResourceStrings.RM(595), ConstantTable.GetValue(672), CType(ConstantTable.GetValue(676), HorizontalAlignment))
+        Dim CH167r = _tempListView.Columns.Add(ResourceStrings.RM(600), ConstantTable.GetValue(680), CType(ConstantTable.GetValue(684), HorizontalAlignment))
         _layoutManager.Initialize()
         ' All setup.
         Me.Visible = ConstantTable.GetValue(688) <> 0
@@ -89,40 +89,40 @@ Partial Public NotInheritable Class LogViewerForm
         ' This has its own Try so the port close and settings save run even after a failure above.
         ' If the port close throws, the settings are not saved.
         Try
-            If SerialPort1.IsOpen Then
-                SerialPort1.Close()
+            If _serialPort.IsOpen Then
+                _serialPort.Close()
             End If
             My.Settings.Save()
         Catch Ex As Exception
         End Try
     End Sub
     Private Sub HandleSizeChanged(sender As Object, e As EventArgs)
-        If RadioButton1.Checked Then
+        If _colorSchemeRadio1.Checked Then
             _reverseMode = CByte(ConstantTable.GetValue(704))
-        ElseIf RadioButton2.Checked Then
+        ElseIf _colorSchemeRadio2.Checked Then
             _reverseMode = CByte(ConstantTable.GetValue(708))
-        ElseIf RadioButton3.Checked Then
+        ElseIf _colorSchemeRadio3.Checked Then
             _reverseMode = CByte(ConstantTable.GetValue(712))
         End If
         ' If no radio button is checked, the previous mode is kept and the legend is drawn with
         ' it.
-        LegendPictureBox.Image = New Bitmap(_frameDecoder.DrawLegend(_reverseMode))
+        _colorSchemePictureBox.Image = New Bitmap(_frameDecoder.DrawLegend(_reverseMode))
     End Sub
     Private Sub HandleRefreshClick(sender As Object, e As EventArgs)
-        If SerialPort1.IsOpen Then
-            SerialPort1.Close()
-            ConnectButton.Image = New Bitmap(Assembly.GetExecutingAssembly().GetManifestResourceStream(ResourceStrings.RM(281)))
+        If _serialPort.IsOpen Then
+            _serialPort.Close()
+            _portStatusPictureBox.Image = New Bitmap(Assembly.GetExecutingAssembly().GetManifestResourceStream(ResourceStrings.RM(281)))
         End If
         ' The list is cleared before enumerating again, so ports that are gone no longer appear.
         ' The earlier selection is lost.
-        PortComboBox.Items.Clear()
+        _comPortComboBox.Items.Clear()
         For Each portName As String In IO.Ports.SerialPort.GetPortNames()
-            PortComboBox.Items.Add(portName)
+            _comPortComboBox.Items.Add(portName)
         Next
-        If PortComboBox.Items.Count > ConstantTable.GetValue(724) Then
-            PortComboBox.SelectedIndex = ConstantTable.GetValue(728)
+        If _comPortComboBox.Items.Count > ConstantTable.GetValue(724) Then
+            _comPortComboBox.SelectedIndex = ConstantTable.GetValue(728)
             MessageBox.Show(ResourceStrings.RM(605), ResourceStrings.RM(664))
-        ElseIf PortComboBox.Items.Count = 0 Then
+        ElseIf _comPortComboBox.Items.Count = 0 Then
             MessageBox.Show(ResourceStrings.RM(687))
         End If
     End Sub

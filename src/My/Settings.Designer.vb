@@ -43,8 +43,6 @@ Namespace My
             End Get
         End Property
     End Class
-End Namespace
-
 
 <Global.Microsoft.VisualBasic.HideModuleNameAttribute(),  _
  Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
@@ -58,3 +56,4 @@ Friend Module SettingsModule
         End Get
     End Property
 End Module
+End Namespace
