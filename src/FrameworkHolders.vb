@@ -114,8 +114,14 @@ Public NotInheritable Class StaticHolder086
 End Class
 
 Public NotInheritable Class StaticHolder074
+    ' Under Mono, libgdiplus leaves a bitmap that has had a Graphics unflipped, so a copy is
+    ' flipped and drawn back over it.
     Public Shared Sub Apply(image As Image, type As RotateFlipType)
-        image.RotateFlip(type)
+        Using copy As Image = CType(image.Clone(), Image), canvas As Graphics = Graphics.FromImage(image)
+            copy.RotateFlip(type)
+            canvas.CompositingMode = CompositingMode.SourceCopy
+            canvas.DrawImageUnscaled(copy, 0, 0)
+        End Using
     End Sub
 End Class
 
