@@ -111,6 +111,8 @@ Partial Public NotInheritable Class LogViewerForm
                     Loop While _frameWidth <= ConstantTable.GetInt32(404)
                     Me._tempListView.EndUpdate()
                     _screenView.Image = _frameDecoder.RenderArrayToBitmap(_calibrationTable, _maxAdjust, _minAdjust, _reverseMode)
+                    ' The raw picture shows the source bitmap that the render rewrote in place.
+                    _thermalImageOrigin.Invalidate()
 
                     If _laserOn Then
                         Dim logLine As String

@@ -126,4 +126,29 @@ Partial Public NotInheritable Class LogViewerForm
             MessageBox.Show(ResourceStrings.RM(687))
         End If
     End Sub
+    Private Sub HandleOpenClick(sender As Object, e As EventArgs)
+        Try
+            _serialPort.PortName = CStr(_comPortComboBox.SelectedItem)
+            _serialPort.BaudRate = 115200
+            _serialPort.Open()
+        Catch Ex As Exception
+            MessageBox.Show("The port could not be opened.")
+            Exit Sub
+        End Try
+        ' Every frame starts with its length: 133 bytes follow in both modes.
+        FrameCount = 133
+        _portStatusPictureBox.Image = New Bitmap(Assembly.GetExecutingAssembly().GetManifestResourceStream("Holders.PortOpen.png"))
+        ' Each poll reads the answer to the previous request, so the first request goes out now.
+        If _rs485Radio.Checked Then
+            SettingsStore.SendRequest(FilterMode, SettingsStore.PrimaryRegister, CUShort(ConstantTable.GetInt32(468)), CUShort(ConstantTable.GetInt32(472)))
+        ElseIf _uartRadio.Checked Then
+            SendCommand(CByte(ConstantTable.GetInt32(476)), CByte(ConstantTable.GetInt32(480)))
+        End If
+    End Sub
+    Private Sub HandleCloseClick(sender As Object, e As EventArgs)
+        If _serialPort.IsOpen Then
+            _serialPort.Close()
+        End If
+        _portStatusPictureBox.Image = New Bitmap(Assembly.GetExecutingAssembly().GetManifestResourceStream(ResourceStrings.RM(281)))
+    End Sub
 End Class

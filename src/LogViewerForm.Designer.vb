@@ -21,6 +21,8 @@ Partial Class LogViewerForm
         AddHandler Me.Load, AddressOf HandleLoad
         AddHandler Me.FormClosing, AddressOf HandleFormClosing
         AddHandler Me._findComButton.Click, AddressOf HandleRefreshClick
+        AddHandler Me._comOpenButton.Click, AddressOf HandleOpenClick
+        AddHandler Me._comCloseButton.Click, AddressOf HandleCloseClick
         AddHandler Me._colorSchemeRadio1.CheckedChanged, AddressOf HandleSizeChanged
         AddHandler Me._colorSchemeRadio2.CheckedChanged, AddressOf HandleSizeChanged
         AddHandler Me._colorSchemeRadio3.CheckedChanged, AddressOf HandleSizeChanged
