@@ -6,6 +6,9 @@ Public NotInheritable Class LinearPredictor
     Private SumSq As Frame()
 
     Public Sub Initialize()
+        ' An 8-tap moving average: eight equal weights.
+        NumTaps = 8
+        NewArray = Enumerable.Repeat(1.0 / NumTaps, NumTaps).ToArray()
         ' Indices 0 to 2 get no Coefficients array.
         ReDim SumSq(16)
 

@@ -151,4 +151,31 @@ Partial Public NotInheritable Class LogViewerForm
         End If
         _portStatusPictureBox.Image = New Bitmap(Assembly.GetExecutingAssembly().GetManifestResourceStream(ResourceStrings.RM(281)))
     End Sub
+    Private Sub HandleScaleChanged(sender As Object, e As EventArgs)
+        _maxAdjust = CShort(_maxNumeric.Value)
+        _minAdjust = CShort(_minNumeric.Value)
+    End Sub
+    Private Sub HandleFirChanged(sender As Object, e As EventArgs)
+        _firEnabled = _checkBoxFir.Checked
+    End Sub
+    Private Sub HandleFileSaveChanged(sender As Object, e As EventArgs)
+        ' Each time logging is switched on, the readings go to a new file named by the time.
+        If _fileSaveCheckBox.Checked Then
+            _comPortName = Path.Combine(_dataFolder, DateTime.Now.ToString("yyyy-MM-dd_HH-mm-ss") & ".csv")
+        End If
+        _laserOn = _fileSaveCheckBox.Checked
+    End Sub
+    Private Sub HandleLaserClick(sender As Object, e As EventArgs)
+        ' The next poll sends the laser request once instead of the usual request.
+        _offsetLevel = 1
+    End Sub
+    Private Sub HandlePlayChanged(sender As Object, e As EventArgs)
+        If _playRadio.Checked Then
+            _pollTimer.Change(ConstantTable.GetValue(528), ConstantTable.GetValue(532))
+            _interpolationMode = 1
+        Else
+            _pollTimer.Change(ConstantTable.GetValue(696), ConstantTable.GetValue(700))
+            _interpolationMode = 0
+        End If
+    End Sub
 End Class

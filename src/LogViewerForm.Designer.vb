@@ -90,6 +90,14 @@ Partial Class LogViewerForm
         Me.Controls.AddRange(New Control() {Me._settingsGroup1, Me._settingsGroup2, Me._colorSchemeGroup, Me._tempListView,
             Me._screenView, Me._thermalImageOrigin, Me._infoLabel1, Me._maxLabel, Me._infoLabel2, Me._avgLabel,
             Me._infoLabel3, Me._minLabel})
+        Me._minNumeric.Value = _minAdjust
+        Me._maxNumeric.Value = _maxAdjust
+        AddHandler Me._minNumeric.ValueChanged, AddressOf HandleScaleChanged
+        AddHandler Me._maxNumeric.ValueChanged, AddressOf HandleScaleChanged
+        AddHandler Me._checkBoxFir.CheckedChanged, AddressOf HandleFirChanged
+        AddHandler Me._fileSaveCheckBox.CheckedChanged, AddressOf HandleFileSaveChanged
+        AddHandler Me._laserButton.Click, AddressOf HandleLaserClick
+        AddHandler Me._playRadio.CheckedChanged, AddressOf HandlePlayChanged
         Me.ResumeLayout(False)
     End Sub
 

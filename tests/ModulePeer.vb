@@ -61,6 +61,33 @@ Friend NotInheritable Class ModulePeer
         Return _received.Count = 0
     End Function
 
+    ''' <summary>Shows the window, opens the port on a new pty pair in the chosen mode, runs body.</summary>
+    Public Shared Sub WithOpenPort(uart As Boolean, body As Action(Of LogViewerForm, ModulePeer))
+        Using peer As New ModulePeer()
+            Dim form As LogViewerForm = ShowForm()
+            Try
+                peer.Open(form, uart)
+                body(form, peer)
+            Finally
+                form.Close()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>Opens the port in the chosen mode and checks the first request that goes out.</summary>
+    Public Sub Open(form As LogViewerForm, uart As Boolean)
+        form._uartRadio.Checked = uart
+        form._comPortComboBox.SelectedItem = PortName
+        form._comOpenButton.PerformClick()
+        Assert.Equal(If(uart, {CByte(&HA5), CByte(1), CByte(0)}, PollRequest), Receive(If(uart, 3, 8)))
+    End Sub
+
+    ''' <summary>Answers the pending request; returns the next one, which follows the reading.</summary>
+    Public Function Answer(frame As Byte(), uart As Boolean) As Byte()
+        Send(frame)
+        Return Receive(If(uart, 3, 8))
+    End Function
+
     Public Sub Send(data As Byte())
         _writer.Write(data, 0, data.Length)
         _writer.Flush()
