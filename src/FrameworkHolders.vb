@@ -185,7 +185,7 @@ Public NotInheritable Class SingletonHolder36
     End Sub
 End Class
 
-Public Class ConfigurationHolder
+Public NotInheritable Class ConfigurationHolder
     Public NotInheritable Class AppSettings
         Public Shared ReadOnly Property Current As LogViewerForm
             Get

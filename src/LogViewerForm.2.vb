@@ -161,13 +161,7 @@ Partial Public NotInheritable Class LogViewerForm
         ' After each pass the next request is sent, so the device keeps being polled.
         If _serialPort.IsOpen Then
             If _offsetLevel = 0 Then
-                If _rs485Radio.Checked Then
-
-                    SettingsStore.SendRequest(FilterMode, SettingsStore.PrimaryRegister, CUShort(ConstantTable.GetInt32(468)), CUShort(ConstantTable.GetInt32(472)))
-
-                ElseIf _uartRadio.Checked Then
-                    SendCommand(CByte(ConstantTable.GetInt32(476)), CByte(ConstantTable.GetInt32(480)))
-                End If
+                SendPollRequest()
 
             Else
                 _offsetLevel = CByte(ConstantTable.GetInt32(484))
@@ -183,6 +177,19 @@ Partial Public NotInheritable Class LogViewerForm
             ' Reset here so the next frame has to pass its check again before anything is shown.
             _expansionEnabled = ConstantTable.GetInt32(504) <> 0
 
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The usual request of the selected mode, whose answer the next poll reads.
+    ''' </summary>
+    Private Sub SendPollRequest()
+        If _rs485Radio.Checked Then
+
+            SettingsStore.SendRequest(FilterMode, SettingsStore.PrimaryRegister, CUShort(ConstantTable.GetInt32(468)), CUShort(ConstantTable.GetInt32(472)))
+
+        ElseIf _uartRadio.Checked Then
+            SendCommand(CByte(ConstantTable.GetInt32(476)), CByte(ConstantTable.GetInt32(480)))
         End If
     End Sub
 

@@ -139,11 +139,7 @@ Partial Public NotInheritable Class LogViewerForm
         FrameCount = 133
         _portStatusPictureBox.Image = New Bitmap(Assembly.GetExecutingAssembly().GetManifestResourceStream("Holders.PortOpen.png"))
         ' Each poll reads the answer to the previous request, so the first request goes out now.
-        If _rs485Radio.Checked Then
-            SettingsStore.SendRequest(FilterMode, SettingsStore.PrimaryRegister, CUShort(ConstantTable.GetInt32(468)), CUShort(ConstantTable.GetInt32(472)))
-        ElseIf _uartRadio.Checked Then
-            SendCommand(CByte(ConstantTable.GetInt32(476)), CByte(ConstantTable.GetInt32(480)))
-        End If
+        SendPollRequest()
     End Sub
     Private Sub HandleCloseClick(sender As Object, e As EventArgs)
         If _serialPort.IsOpen Then

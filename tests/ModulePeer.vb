@@ -113,5 +113,7 @@ Friend NotInheritable Class ModulePeer
         If Not _socat.HasExited Then _socat.Kill()
         _socat.WaitForExit()
         _writer.Dispose()
+        File.Delete(PortName)
+        File.Delete(PeerPath)
     End Sub
 End Class
