@@ -113,7 +113,9 @@ End Sub
 ''' </summary>
 Private Sub SetGrayColor(value As Single, maximum As Single, minimum As Single)
 Dim level As Single
-If value > maximum Then
+' A value at the maximum takes the maximum's level, so a range closed to one value never divides 0
+' by 0.
+If value >= maximum Then
 level = ConstantTable.GetSingle(4836)
 ElseIf value < minimum Then
 level = ConstantTable.GetSingle(4840)
@@ -132,7 +134,8 @@ End Sub
 ''' </summary>
 Private Sub SetHeatColor(value As Single, maximum As Single, minimum As Single)
 Dim level As Single
-If value > maximum Then
+' As in SetGrayColor, a value at the maximum takes the maximum's level without dividing.
+If value >= maximum Then
 level = ConstantTable.GetSingle(4852)
 ElseIf value < minimum Then
 level = ConstantTable.GetSingle(4856)

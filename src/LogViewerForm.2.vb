@@ -31,7 +31,11 @@ Partial Public NotInheritable Class LogViewerForm
 
                 ReDim ImageBuffer(MaxTemperatureRaw - ConstantTable.GetInt32(216) + ConstantTable.GetInt32(220) - 1)
 
-                _serialPort.Read(ImageBuffer, ConstantTable.GetInt32(224), MaxTemperatureRaw)
+                Dim received As Integer = _serialPort.Read(ImageBuffer, ConstantTable.GetInt32(224), MaxTemperatureRaw)
+                ' Read returns only what has arrived so far, so it goes on until the whole frame is in.
+                Do While received < MaxTemperatureRaw
+                    received += _serialPort.Read(ImageBuffer, ConstantTable.GetInt32(224) + received, MaxTemperatureRaw - received)
+                Loop
 
                 If _rs485Radio.Checked Then
 

@@ -1,3 +1,5 @@
+Imports System.Threading
+
 Public Class SerialTests
     Private Shared Function Grid(offset As Single) As Single()
         Return Enumerable.Range(0, 64).Select(Function(i) offset + i / 10.0F).ToArray()
@@ -32,6 +34,30 @@ Public Class SerialTests
     <Fact>
     Public Sub UartFrameFillsTableAndLabels()
         ReadAndKeep(True, Nothing)
+    End Sub
+
+    <Fact>
+    Public Sub FrameArrivingInTwoPartsIsReadWhole()
+        ModulePeer.WithOpenPort(False,
+            Sub(form, peer)
+                Dim frame As Byte() = ModulePeer.Frame(False, 21.5F, Grid(20))
+                peer.Send(frame.Take(60).ToArray())
+                ' The rest comes once a poll has begun to read the frame; then a whole frame, for a
+                ' poll that may have queued up meanwhile and waits for an answer of its own.
+                Dim rest As New Thread(Sub()
+                                           While form.ImageBuffer Is Nothing
+                                               Thread.Sleep(10)
+                                           End While
+                                           Thread.Sleep(100)
+                                           peer.Send(frame.Skip(60).ToArray())
+                                           Thread.Sleep(300)
+                                           peer.Send(frame)
+                                       End Sub)
+                rest.Start()
+                peer.Receive(8)
+                rest.Join()
+                Assert.Equal(Expected(Grid(20)), Table(form))
+            End Sub)
     End Sub
 
     <Fact>

@@ -53,6 +53,9 @@ Public Class WindowTests
             For mode As Byte = 0 To 2
                 Dim map As Bitmap = renderer.RenderArrayToBitmap(values, 40, 20, mode)
                 Assert.Equal(expected(mode), {Rgb(map, 45, 75), Rgb(map, 225, 45), Rgb(map, 435, 75)})
+                ' A flat grid with the range closed to its one value takes the maximum's colour.
+                Dim flat As Bitmap = renderer.RenderArrayToBitmap(Enumerable.Repeat(30.0F, 64).ToArray(), 30, 30, mode)
+                Assert.Equal(expected(mode)(0), Rgb(flat, 225, 45))
             Next
             form._checkBoxReverse.Checked = True
             Dim flipped As Bitmap = renderer.RenderArrayToBitmap(values, 40, 20, 1)
