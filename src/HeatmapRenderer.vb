@@ -328,6 +328,7 @@ InstanceHolder10.Apply(canvas, CType(ConstantTable.GetInt32(5476), Drawing2D.Int
 End If
 StaticHolder116.Apply(canvas, CType(ConstantTable.GetInt32(5480), Drawing2D.PixelOffsetMode))
 StaticHolder086.Apply(canvas, sourceCopy, destRect, ConstantTable.GetInt32(5484), ConstantTable.GetInt32(5488), ConstantTable.GetInt32(5492), ConstantTable.GetInt32(5496), CType(ConstantTable.GetInt32(5500), GraphicsUnit))
+sourceCopy.Dispose()
 ' The flip is applied to the finished output, after scaling, so it flips the whole displayed
 ' image.
 If SingletonHolder102.Apply(InstanceHolder133.Apply(ConfigurationHolder.AppSettings.Current)) Then
@@ -471,10 +472,12 @@ Case 2
 SetLegendRainbow(position, maximum, ConstantTable.GetSingle(5820))
 Exit Select
 End Select
-' A new pen is made for every line, because each line has its own colour.
+' A new pen is made for every line, because each line has its own colour, and released after it.
 linePen = InstanceHolder141.Invoke(InstanceHolder15.Invoke(legendRed, legendGreen, legendBlue))
 SingletonHolder62.Apply(canvas, linePen, position, ConstantTable.GetInt32(5824), position, lineBottom)
+linePen.Dispose()
 Next
+InstanceHolder043.Apply(canvas)
 canvas = GraphicsHolder.Canvas
 position = ConstantTable.GetInt32(5832)
 maximum = ConstantTable.GetInt32(5836)

@@ -114,7 +114,10 @@ Partial Public NotInheritable Class LogViewerForm
                         _frameWidth = CUShort(_frameWidth + ConstantTable.GetInt32(400))
                     Loop While _frameWidth <= ConstantTable.GetInt32(404)
                     Me._tempListView.EndUpdate()
+                    ' Each render returns a new bitmap, so the one shown before is released.
+                    Dim previousImage As Image = _screenView.Image
                     _screenView.Image = _frameDecoder.RenderArrayToBitmap(_calibrationTable, _maxAdjust, _minAdjust, _reverseMode)
+                    If previousImage IsNot Nothing Then previousImage.Dispose()
                     ' The raw picture shows the source bitmap that the render rewrote in place.
                     _thermalImageOrigin.Invalidate()
 
@@ -137,9 +140,12 @@ Partial Public NotInheritable Class LogViewerForm
                             ' The file is opened and closed for each reading, so it is not held
                             ' open between polls.
                             _logWriter = New StreamWriter(_comPortName, ConstantTable.GetInt32(460) <> 0, Encoding.Default)
-                            _logWriter.WriteLine(logLine)
-                            _logWriter.Flush()
-                            _logWriter.Close()
+                            ' Using closes the file even when a write fails.
+                            Using _logWriter
+                                _logWriter.WriteLine(logLine)
+                                _logWriter.Flush()
+                                _logWriter.Close()
+                            End Using
                             _fileSaveEnabled = ConstantTable.GetInt32(464) <> 0
                         Catch ex As Exception
                         End Try

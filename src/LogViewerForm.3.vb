@@ -106,7 +106,12 @@ Partial Public NotInheritable Class LogViewerForm
         End If
         ' If no radio button is checked, the previous mode is kept and the legend is drawn with
         ' it.
-        _colorSchemePictureBox.Image = New Bitmap(_frameDecoder.DrawLegend(_reverseMode))
+        ' The legend copy and the legend shown before are released once the new one is shown.
+        Dim previousLegend As Image = _colorSchemePictureBox.Image
+        Using legend As Image = _frameDecoder.DrawLegend(_reverseMode)
+            _colorSchemePictureBox.Image = New Bitmap(legend)
+        End Using
+        If previousLegend IsNot Nothing Then previousLegend.Dispose()
     End Sub
     Private Sub HandleRefreshClick(sender As Object, e As EventArgs)
         If _serialPort.IsOpen Then
