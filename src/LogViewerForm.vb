@@ -36,7 +36,7 @@ Partial Public NotInheritable Class LogViewerForm
     Private _minTemperatureRaw As UShort = CUShort(ConstantTable.GetConstant(3828))
     Public MaxTemperatureRaw As UShort = CUShort(ConstantTable.GetConstant(3832))
     Public ImageBuffer() As Byte
-    Private _calibrationTable() As Single = FloatBufferFactory.Create(ConstantTable.GetConstant(3836))
+    Private _calibrationTable() As Single = New Single(ConstantTable.GetConstant(3836) - 1) {}
     Public FrameCount As Integer
     Private _tempOffset As Short
     Private _tempScale As Short
@@ -63,7 +63,7 @@ Partial Public NotInheritable Class LogViewerForm
     ''' </summary>
     Private _frameWidth As UShort
     Private _frameHeight As UShort
-    Private _frameBuffer() As Byte = ByteArrayFactory.Create(ConstantTable.GetConstant(3876))
+    Private _frameBuffer() As Byte = New Byte(ConstantTable.GetConstant(3876) - 1) {}
     Private _frameSize As Integer = ConstantTable.GetConstant(3880)
     Private _fileSaveEnabled As Boolean = CBool(ConstantTable.GetConstant(3884))
     Private _logWriter As System.IO.StreamWriter
@@ -88,12 +88,10 @@ Partial Public NotInheritable Class LogViewerForm
     ''' </summary>
     Public Sub New()
         MyBase.New()
-        PointScaler.Initialize(_minPoint)
-        PointScaler.Initialize(_maxPoint)
-        ' New Bitmap(Image) needs a non-null Image and throws if the holder returns Nothing. The
-        ' CType throws InvalidCastException if the result is not an Image.
-        _originBitmap = New Bitmap(CType(InstanceHolder09.Invoke(), Image))
-        _colorSchemeBitmap = New Bitmap(CType(StaticHolder123.Invoke(), Image))
+        _minPoint = New Point(0, 0)
+        _maxPoint = New Point(0, 0)
+        _originBitmap = New Bitmap(System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("Holders.ThermalOrigin.png"))
+        _colorSchemeBitmap = New Bitmap(System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("Holders.ColorScheme.png"))
         InitializeComponent()
     End Sub
 
@@ -108,7 +106,7 @@ Partial Public NotInheritable Class LogViewerForm
         _frameBuffer(ConstantTable.GetConstant(196)) = value
         ' The whole buffer goes out, bounded by the two constant arguments, immediately after the
         ' three writes.
-        InstanceHolder011.Execute(InstanceHolder19.Execute(Me), _frameBuffer, ConstantTable.GetConstant(200), ConstantTable.GetConstant(204))
+        _serialPort.Write(_frameBuffer, ConstantTable.GetConstant(200), ConstantTable.GetConstant(204))
     End Sub
 
     Friend WithEvents _rs485Radio As System.Windows.Forms.RadioButton
