@@ -3,8 +3,8 @@
 ''' viewer writes to the form's serial port.
 ''' </summary>
 Public Class DeviceSettings
-    Public ReadOnly PrimaryRegister As UShort = &H100
-    Public ReadOnly SecondaryRegister As UShort = &H200
+    Public ReadOnly PollRegister As UShort = &H100
+    Public ReadOnly LaserRegister As UShort = &H200
     Public Checksum As UShort
     Public ReceivedChecksum As UShort
 

@@ -2,27 +2,27 @@ Public NotInheritable Class LinearPredictor
     Private NumTaps As Byte
     Private Const Npts As Integer = 7
     Public SampleCount As Integer
-    Private NewArray As Double()
-    Private SumSq As Frame()
+    Private Weights As Double()
+    Private Channels As Frame()
 
     Public Sub Initialize()
         ' An 8-tap moving average: eight equal weights.
         NumTaps = 8
-        NewArray = Enumerable.Repeat(1.0 / NumTaps, NumTaps).ToArray()
-        ' Indices 0 to 2 get no Coefficients array.
-        ReDim SumSq(16)
+        Weights = Enumerable.Repeat(1.0 / NumTaps, NumTaps).ToArray()
+        ' Indices 0 to 2 get no Samples array.
+        ReDim Channels(16)
 
         'Set Initial Values for Detector
         For j As Integer = 3 To 16
-            With SumSq(j)
-                ReDim .Coefficients(Npts)
+            With Channels(j)
+                ReDim .Samples(Npts)
             End With
         Next
         For j As Integer = 3 To 16
             For i As Integer = 0 To NumTaps - 1
-                SumSq(j).Coefficients(i) = 1
+                Channels(j).Samples(i) = 1
             Next
-            SumSq(j).Position = 0
+            Channels(j).Position = 0
         Next
     End Sub
 
@@ -34,29 +34,29 @@ Public NotInheritable Class LinearPredictor
             Call PutValIntoArray(CDbl(data(j)), j)
             ' The first two acquisitions pass through unfiltered.
             If SampleCount > 2 Then 'If SampleCount>2 write the filtered value for this channel
-                data(j) = GetStandardDeviation(j)
+                data(j) = GetFilteredValue(j)
             End If
         Next
     End Sub
     Private Sub PutValIntoArray(ByVal Val As Double, ByVal chan As Integer)
-        SumSq(chan).Coefficients(SumSq(chan).Position) = Val 'Puts the Val into the Struct array for this channel
-        SumSq(chan).Position += 1 'This controls cycling through the detector array
+        Channels(chan).Samples(Channels(chan).Position) = Val 'Puts the Val into the Struct array for this channel
+        Channels(chan).Position += 1 'This controls cycling through the detector array
         ' Position runs 0 to Npts inclusive, matching the Npts+1 slots from ReDim.
-        If SumSq(chan).Position > Npts Then SumSq(chan).Position = 0
+        If Channels(chan).Position > Npts Then Channels(chan).Position = 0
     End Sub
-    Private Function GetStandardDeviation(ByVal chan As Integer) As Single
-        Dim ValSq As Double
+    Private Function GetFilteredValue(ByVal chan As Integer) As Single
+        Dim sum As Double
         ' Position is the next slot to write, so stepping back before each read pairs tap 0 with
         ' the newest stored value.
-        Dim k As Integer = SumSq(chan).Position
+        Dim k As Integer = Channels(chan).Position
         For i As Integer = 0 To NumTaps - 1
             If k <> 0 Then k -= 1 Else k = NumTaps - 1
-            ValSq += SumSq(chan).Coefficients(k) * NewArray(i)
+            sum += Channels(chan).Samples(k) * Weights(i)
         Next
-        Return CSng(ValSq) 'Return value needs to be a float
+        Return CSng(sum) 'Return value needs to be a float
     End Function
     Public Structure Frame
-        Public Coefficients() As Double
+        Public Samples() As Double
         Public Position As Integer
     End Structure
 End Class

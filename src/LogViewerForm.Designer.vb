@@ -23,9 +23,9 @@ Partial Class LogViewerForm
         AddHandler Me._findComButton.Click, AddressOf HandleRefreshClick
         AddHandler Me._comOpenButton.Click, AddressOf HandleOpenClick
         AddHandler Me._comCloseButton.Click, AddressOf HandleCloseClick
-        AddHandler Me._colorSchemeRadio1.CheckedChanged, AddressOf HandleSizeChanged
-        AddHandler Me._colorSchemeRadio2.CheckedChanged, AddressOf HandleSizeChanged
-        AddHandler Me._colorSchemeRadio3.CheckedChanged, AddressOf HandleSizeChanged
+        AddHandler Me._colorSchemeRadio1.CheckedChanged, AddressOf HandleColorSchemeChanged
+        AddHandler Me._colorSchemeRadio2.CheckedChanged, AddressOf HandleColorSchemeChanged
+        AddHandler Me._colorSchemeRadio3.CheckedChanged, AddressOf HandleColorSchemeChanged
         Me.SuspendLayout()
         '
         ' Port: choose, find, open and close it; the picture shows whether it is open.

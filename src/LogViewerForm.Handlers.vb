@@ -30,10 +30,10 @@ Partial Public NotInheritable Class LogViewerForm
         Catch Ex As Exception
             MessageBox.Show(ResourceStrings.RM(416))
         End Try
-        _frameDecoder.LoadSourceBitmaps()
+        _heatmapRenderer.LoadSourceBitmaps()
         ' The period given here never takes effect, because the Change call on the next line
         ' resets both the due time and the period.
-        _pollTimer = New Threading.Timer(_pollCallback, ConstantTable.GetValue(520) <> 0, ConstantTable.GetValue(524), _minTemperatureRaw)
+        _pollTimer = New Threading.Timer(_pollCallback, ConstantTable.GetValue(520) <> 0, ConstantTable.GetValue(524), _pollPeriod)
         _pollTimer.Change(ConstantTable.GetValue(528), ConstantTable.GetValue(532))
         ' Add the datacolumns to the listview
         ' -------------------------------------------------------------------------
@@ -64,7 +64,7 @@ Partial Public NotInheritable Class LogViewerForm
         Dim CH167p = _tempListView.Columns.Add(ResourceStrings.RM(590), ConstantTable.GetValue(664), CType(ConstantTable.GetValue(668), HorizontalAlignment))
         Dim CH167q = _tempListView.Columns.Add(ResourceStrings.RM(595), ConstantTable.GetValue(672), CType(ConstantTable.GetValue(676), HorizontalAlignment))
         Dim CH167r = _tempListView.Columns.Add(ResourceStrings.RM(600), ConstantTable.GetValue(680), CType(ConstantTable.GetValue(684), HorizontalAlignment))
-        _layoutManager.Initialize()
+        _firFilter.Initialize()
         ' All setup.
         Me.Visible = ConstantTable.GetValue(688) <> 0
     End Sub
@@ -72,13 +72,13 @@ Partial Public NotInheritable Class LogViewerForm
         Try
             ' The timer is stopped and released only in this mode. In other modes it is left as it
             ' is.
-            If _interpolationMode = ConstantTable.GetValue(692) Then
+            If _playing = ConstantTable.GetValue(692) Then
                 _pollTimer.Change(ConstantTable.GetValue(696), ConstantTable.GetValue(700))
                 _pollTimer.Dispose()
             End If
             ' The log writer is closed only when file saving is on. Any error from Close is
             ' ignored.
-            If _fileSaveEnabled Then
+            If _logFileOpen Then
                 Try
                     _logWriter.Close()
                 Catch Ex As Exception
@@ -96,19 +96,19 @@ Partial Public NotInheritable Class LogViewerForm
         Catch Ex As Exception
         End Try
     End Sub
-    Private Sub HandleSizeChanged(sender As Object, e As EventArgs)
+    Private Sub HandleColorSchemeChanged(sender As Object, e As EventArgs)
         If _colorSchemeRadio1.Checked Then
-            _reverseMode = CByte(ConstantTable.GetValue(704))
+            _colorMode = CByte(ConstantTable.GetValue(704))
         ElseIf _colorSchemeRadio2.Checked Then
-            _reverseMode = CByte(ConstantTable.GetValue(708))
+            _colorMode = CByte(ConstantTable.GetValue(708))
         ElseIf _colorSchemeRadio3.Checked Then
-            _reverseMode = CByte(ConstantTable.GetValue(712))
+            _colorMode = CByte(ConstantTable.GetValue(712))
         End If
         ' If no radio button is checked, the previous mode is kept and the legend is drawn with
         ' it.
         ' The legend copy and the legend shown before are released once the new one is shown.
         Dim previousLegend As Image = _colorSchemePictureBox.Image
-        Using legend As Image = _frameDecoder.DrawLegend(_reverseMode)
+        Using legend As Image = _heatmapRenderer.DrawLegend(_colorMode)
             _colorSchemePictureBox.Image = New Bitmap(legend)
         End Using
         If previousLegend IsNot Nothing Then previousLegend.Dispose()
@@ -141,7 +141,7 @@ Partial Public NotInheritable Class LogViewerForm
             Exit Sub
         End Try
         ' Every frame starts with its length: 133 bytes follow in both modes.
-        FrameCount = 133
+        FrameLength = 133
         _portStatusPictureBox.Image = New Bitmap(Assembly.GetExecutingAssembly().GetManifestResourceStream("Holders.PortOpen.png"))
         ' Each poll reads the answer to the previous request, so the first request goes out now.
         SendPollRequest()
@@ -162,21 +162,21 @@ Partial Public NotInheritable Class LogViewerForm
     Private Sub HandleFileSaveChanged(sender As Object, e As EventArgs)
         ' Each time logging is switched on, the readings go to a new file named by the time.
         If _fileSaveCheckBox.Checked Then
-            _comPortName = Path.Combine(_dataFolder, DateTime.Now.ToString("yyyy-MM-dd_HH-mm-ss") & ".csv")
+            _logFilePath = Path.Combine(_dataFolder, DateTime.Now.ToString("yyyy-MM-dd_HH-mm-ss") & ".csv")
         End If
-        _laserOn = _fileSaveCheckBox.Checked
+        _logEnabled = _fileSaveCheckBox.Checked
     End Sub
     Private Sub HandleLaserClick(sender As Object, e As EventArgs)
         ' The next poll sends the laser request once instead of the usual request.
-        _offsetLevel = 1
+        _laserRequested = 1
     End Sub
     Private Sub HandlePlayChanged(sender As Object, e As EventArgs)
         If _playRadio.Checked Then
             _pollTimer.Change(ConstantTable.GetValue(528), ConstantTable.GetValue(532))
-            _interpolationMode = 1
+            _playing = 1
         Else
             _pollTimer.Change(ConstantTable.GetValue(696), ConstantTable.GetValue(700))
-            _interpolationMode = 0
+            _playing = 0
         End If
     End Sub
 End Class

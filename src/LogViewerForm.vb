@@ -8,8 +8,8 @@ Partial Public NotInheritable Class LogViewerForm
     ''' </summary>
     Public Shared Instance As LogViewerForm
     Public SettingsStore As DeviceSettings = New DeviceSettings()
-    Private _frameDecoder As HeatmapRenderer = New HeatmapRenderer()
-    Private _layoutManager As LinearPredictor = New LinearPredictor()
+    Private _heatmapRenderer As HeatmapRenderer = New HeatmapRenderer()
+    Private _firFilter As LinearPredictor = New LinearPredictor()
 
     ''' <summary>
     ''' Nothing until a timer is created. A System.Threading.Timer runs its callback on a
@@ -31,44 +31,44 @@ Partial Public NotInheritable Class LogViewerForm
     Private Shared _syncFlag As Byte
     Private Shared _trimFlag As Byte
     Private Shared _powerFlag As Byte
-    Private _interpolationMode As Byte = CByte(ConstantTable.GetConstant(3824))
+    Private _playing As Byte = CByte(ConstantTable.GetConstant(3824))
     Private Shared _pixelCount As UShort
-    Private _minTemperatureRaw As UShort = CUShort(ConstantTable.GetConstant(3828))
-    Public MaxTemperatureRaw As UShort = CUShort(ConstantTable.GetConstant(3832))
+    Private _pollPeriod As UShort = CUShort(ConstantTable.GetConstant(3828))
+    Public ReceivedLength As UShort = CUShort(ConstantTable.GetConstant(3832))
     Public ImageBuffer() As Byte
-    Private _calibrationTable() As Single = New Single(ConstantTable.GetConstant(3836) - 1) {}
-    Public FrameCount As Integer
-    Private _tempOffset As Short
-    Private _tempScale As Short
-    Public FilterMode As Byte = CByte(ConstantTable.GetConstant(3840))
+    Private _temperatures() As Single = New Single(ConstantTable.GetConstant(3836) - 1) {}
+    Public FrameLength As Integer
+    Private _highByte As Short
+    Private _lowByte As Short
+    Public ModuleAddress As Byte = CByte(ConstantTable.GetConstant(3840))
     Private _dataFolder As String
-    Private _laserOn As Boolean = CBool(ConstantTable.GetConstant(3844))
+    Private _logEnabled As Boolean = CBool(ConstantTable.GetConstant(3844))
     Private _captureIndex As Integer = ConstantTable.GetConstant(3848)
     Private _statusText As String
     Private _gainLevel As Byte = CByte(ConstantTable.GetConstant(3852))
-    Private _offsetLevel As Byte = CByte(ConstantTable.GetConstant(3856))
+    Private _laserRequested As Byte = CByte(ConstantTable.GetConstant(3856))
     ''' <summary>
     ''' Holds DateTime.MinValue until the first assignment.
     ''' </summary>
     Private _lastCaptureTime As DateTime
-    Private _brightnessLevel As Byte
-    Private _expansionEnabled As Boolean = CBool(ConstantTable.GetConstant(3860))
-    Private _selectedItem As System.Windows.Forms.ListViewItem
-    Private _reverseMode As Byte = CByte(ConstantTable.GetConstant(3864))
+    Private _pixelIndex As Byte
+    Private _frameAccepted As Boolean = CBool(ConstantTable.GetConstant(3860))
+    Private _rowItem As System.Windows.Forms.ListViewItem
+    Private _colorMode As Byte = CByte(ConstantTable.GetConstant(3864))
     Private _minAdjust As Short = CShort(ConstantTable.GetConstant(3868))
     Private _maxAdjust As Short = CShort(ConstantTable.GetConstant(3872))
 
     ''' <summary>
     ''' Both dimensions are UShort, so each is limited to 0 through 65535.
     ''' </summary>
-    Private _frameWidth As UShort
-    Private _frameHeight As UShort
-    Private _frameBuffer() As Byte = New Byte(ConstantTable.GetConstant(3876) - 1) {}
-    Private _frameSize As Integer = ConstantTable.GetConstant(3880)
-    Private _fileSaveEnabled As Boolean = CBool(ConstantTable.GetConstant(3884))
+    Private _row As UShort
+    Private _index As UShort
+    Private _commandBuffer() As Byte = New Byte(ConstantTable.GetConstant(3876) - 1) {}
+    Private _logCounter As Integer = ConstantTable.GetConstant(3880)
+    Private _logFileOpen As Boolean = CBool(ConstantTable.GetConstant(3884))
     Private _logWriter As System.IO.StreamWriter
-    Private _emissivity As Single
-    Private _comPortName As String
+    Private _ambientTemperature As Single
+    Private _logFilePath As String
     Private _saveFolder As String
     Private _firEnabled As Boolean = CBool(ConstantTable.GetConstant(3888))
     ''' <summary>
@@ -96,17 +96,17 @@ Partial Public NotInheritable Class LogViewerForm
     End Sub
 
     ''' <summary>
-    ''' Only three positions of the shared _frameBuffer are rewritten, and every other byte keeps
+    ''' Only three positions of the shared _commandBuffer are rewritten, and every other byte keeps
     ''' whatever it held before. Two calls that overlap would mix their command and value bytes in
     ''' the same buffer.
     ''' </summary>
     Private Sub SendCommand(ByVal command As Byte, ByVal value As Byte)
-        _frameBuffer(ConstantTable.GetConstant(184)) = CByte(ConstantTable.GetConstant(188))
-        _frameBuffer(ConstantTable.GetConstant(192)) = command
-        _frameBuffer(ConstantTable.GetConstant(196)) = value
+        _commandBuffer(ConstantTable.GetConstant(184)) = CByte(ConstantTable.GetConstant(188))
+        _commandBuffer(ConstantTable.GetConstant(192)) = command
+        _commandBuffer(ConstantTable.GetConstant(196)) = value
         ' The whole buffer goes out, bounded by the two constant arguments, immediately after the
         ' three writes.
-        _serialPort.Write(_frameBuffer, ConstantTable.GetConstant(200), ConstantTable.GetConstant(204))
+        _serialPort.Write(_commandBuffer, ConstantTable.GetConstant(200), ConstantTable.GetConstant(204))
     End Sub
 
     Friend WithEvents _rs485Radio As System.Windows.Forms.RadioButton
