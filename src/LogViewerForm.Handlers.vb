@@ -37,33 +37,29 @@ Partial Public NotInheritable Class LogViewerForm
         _pollTimer.Change(ConstantTable.GetValue(528), ConstantTable.GetValue(532))
         ' Add the datacolumns to the listview
         ' -------------------------------------------------------------------------
-        Dim LT = _tempListView.GetType()
-        Dim LPI = ResourceStrings.RM(511)
-        Dim LBF = ConstantTable.GetValue(536)
-        Dim LINV = Me._tempListView
-        Dim LPARM(ConstantTable.GetValue(540) - 1) As Object
-        LPARM(ConstantTable.GetValue(544)) = ConstantTable.GetValue(548) <> 0
+        Dim arguments(ConstantTable.GetValue(540) - 1) As Object
+        arguments(ConstantTable.GetValue(544)) = ConstantTable.GetValue(548) <> 0
         ' This sets a list view member through reflection. Its name and binding flags are read at
         ' runtime. This call is outside any Try, so a MissingMemberException here ends the load
         ' handler before the columns are added.
-        Dim LPARMT = LT.InvokeMember(LPI, CType(LBF, BindingFlags), Nothing, LINV, LPARM)
-        Dim CH167 = _tempListView.Columns.Add(ResourceStrings.RM(540), ConstantTable.GetValue(552), CType(ConstantTable.GetValue(556), HorizontalAlignment))
-        Dim CH167b = _tempListView.Columns.Add(ResourceStrings.RM(545), ConstantTable.GetValue(560), CType(ConstantTable.GetValue(564), HorizontalAlignment))
-        Dim CH167c = _tempListView.Columns.Add(ResourceStrings.RM(548), ConstantTable.GetValue(568), CType(ConstantTable.GetValue(572), HorizontalAlignment))
-        Dim CH167e = _tempListView.Columns.Add(ResourceStrings.RM(551), ConstantTable.GetValue(576), CType(ConstantTable.GetValue(580), HorizontalAlignment))
-        Dim CH167f = _tempListView.Columns.Add(ResourceStrings.RM(554), ConstantTable.GetValue(584), CType(ConstantTable.GetValue(588), HorizontalAlignment))
-        Dim CH167g = _tempListView.Columns.Add(ResourceStrings.RM(557), ConstantTable.GetValue(592), CType(ConstantTable.GetValue(596), HorizontalAlignment))
-        Dim CH167h = _tempListView.Columns.Add(ResourceStrings.RM(560), ConstantTable.GetValue(600), CType(ConstantTable.GetValue(604), HorizontalAlignment))
-        Dim CH167i = _tempListView.Columns.Add(ResourceStrings.RM(563), ConstantTable.GetValue(608), CType(ConstantTable.GetValue(612), HorizontalAlignment))
-        Dim CH167j = _tempListView.Columns.Add(ResourceStrings.RM(566), ConstantTable.GetValue(616), CType(ConstantTable.GetValue(620), HorizontalAlignment))
-        Dim CH167k = _tempListView.Columns.Add(ResourceStrings.RM(569), ConstantTable.GetValue(624), CType(ConstantTable.GetValue(628), HorizontalAlignment))
-        Dim CH167l = _tempListView.Columns.Add(ResourceStrings.RM(572), ConstantTable.GetValue(632), CType(ConstantTable.GetValue(636), HorizontalAlignment))
-        Dim CH167m = _tempListView.Columns.Add(ResourceStrings.RM(575), ConstantTable.GetValue(640), CType(ConstantTable.GetValue(644), HorizontalAlignment))
-        Dim CH167n = _tempListView.Columns.Add(ResourceStrings.RM(580), ConstantTable.GetValue(648), CType(ConstantTable.GetValue(652), HorizontalAlignment))
-        Dim CH167o = _tempListView.Columns.Add(ResourceStrings.RM(585), ConstantTable.GetValue(656), CType(ConstantTable.GetValue(660), HorizontalAlignment))
-        Dim CH167p = _tempListView.Columns.Add(ResourceStrings.RM(590), ConstantTable.GetValue(664), CType(ConstantTable.GetValue(668), HorizontalAlignment))
-        Dim CH167q = _tempListView.Columns.Add(ResourceStrings.RM(595), ConstantTable.GetValue(672), CType(ConstantTable.GetValue(676), HorizontalAlignment))
-        Dim CH167r = _tempListView.Columns.Add(ResourceStrings.RM(600), ConstantTable.GetValue(680), CType(ConstantTable.GetValue(684), HorizontalAlignment))
+        _tempListView.GetType().InvokeMember(ResourceStrings.RM(511), CType(ConstantTable.GetValue(536), BindingFlags), Nothing, _tempListView, arguments)
+        _tempListView.Columns.Add(ResourceStrings.RM(540), ConstantTable.GetValue(552), CType(ConstantTable.GetValue(556), HorizontalAlignment))
+        _tempListView.Columns.Add(ResourceStrings.RM(545), ConstantTable.GetValue(560), CType(ConstantTable.GetValue(564), HorizontalAlignment))
+        _tempListView.Columns.Add(ResourceStrings.RM(548), ConstantTable.GetValue(568), CType(ConstantTable.GetValue(572), HorizontalAlignment))
+        _tempListView.Columns.Add(ResourceStrings.RM(551), ConstantTable.GetValue(576), CType(ConstantTable.GetValue(580), HorizontalAlignment))
+        _tempListView.Columns.Add(ResourceStrings.RM(554), ConstantTable.GetValue(584), CType(ConstantTable.GetValue(588), HorizontalAlignment))
+        _tempListView.Columns.Add(ResourceStrings.RM(557), ConstantTable.GetValue(592), CType(ConstantTable.GetValue(596), HorizontalAlignment))
+        _tempListView.Columns.Add(ResourceStrings.RM(560), ConstantTable.GetValue(600), CType(ConstantTable.GetValue(604), HorizontalAlignment))
+        _tempListView.Columns.Add(ResourceStrings.RM(563), ConstantTable.GetValue(608), CType(ConstantTable.GetValue(612), HorizontalAlignment))
+        _tempListView.Columns.Add(ResourceStrings.RM(566), ConstantTable.GetValue(616), CType(ConstantTable.GetValue(620), HorizontalAlignment))
+        _tempListView.Columns.Add(ResourceStrings.RM(569), ConstantTable.GetValue(624), CType(ConstantTable.GetValue(628), HorizontalAlignment))
+        _tempListView.Columns.Add(ResourceStrings.RM(572), ConstantTable.GetValue(632), CType(ConstantTable.GetValue(636), HorizontalAlignment))
+        _tempListView.Columns.Add(ResourceStrings.RM(575), ConstantTable.GetValue(640), CType(ConstantTable.GetValue(644), HorizontalAlignment))
+        _tempListView.Columns.Add(ResourceStrings.RM(580), ConstantTable.GetValue(648), CType(ConstantTable.GetValue(652), HorizontalAlignment))
+        _tempListView.Columns.Add(ResourceStrings.RM(585), ConstantTable.GetValue(656), CType(ConstantTable.GetValue(660), HorizontalAlignment))
+        _tempListView.Columns.Add(ResourceStrings.RM(590), ConstantTable.GetValue(664), CType(ConstantTable.GetValue(668), HorizontalAlignment))
+        _tempListView.Columns.Add(ResourceStrings.RM(595), ConstantTable.GetValue(672), CType(ConstantTable.GetValue(676), HorizontalAlignment))
+        _tempListView.Columns.Add(ResourceStrings.RM(600), ConstantTable.GetValue(680), CType(ConstantTable.GetValue(684), HorizontalAlignment))
         _firFilter.Initialize()
         ' All setup.
         Me.Visible = ConstantTable.GetValue(688) <> 0

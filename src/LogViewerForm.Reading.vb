@@ -39,7 +39,7 @@ Partial Public NotInheritable Class LogViewerForm
 
                 If _rs485Radio.Checked Then
 
-                    SettingsStore.Checksum = CUShort(SettingsStore.ComputeChecksum(ImageBuffer, CUShort(ReceivedLength - ConstantTable.GetInt32(228))))
+                    SettingsStore.Checksum = SettingsStore.ComputeChecksum(ImageBuffer, CUShort(ReceivedLength - ConstantTable.GetInt32(228)))
                     ' The received checksum is two bytes near the frame end: the first is shifted
                     ' up, then the second is ORed in as the low part.
                     SettingsStore.ReceivedChecksum = ImageBuffer(ReceivedLength - ConstantTable.GetInt32(232))
@@ -108,7 +108,7 @@ Partial Public NotInheritable Class LogViewerForm
                         ' Items(_row) must be the row just added, so row numbers must match
                         ' list positions counted from the Clear.
                         Do
-                            Me._tempListView.Items(_row).SubItems.Add(Format(_temperatures(ConstantTable.GetInt32(388) * _index + _row), ResourceStrings.GetString(296)).ToString())
+                            Me._tempListView.Items(_row).SubItems.Add(Format(_temperatures(ConstantTable.GetInt32(388) * _index + _row), ResourceStrings.GetString(296)))
                             _index = CUShort(_index + ConstantTable.GetInt32(392))
                         Loop While _index <= ConstantTable.GetInt32(396)
                         _row = CUShort(_row + ConstantTable.GetInt32(400))
@@ -126,7 +126,7 @@ Partial Public NotInheritable Class LogViewerForm
                         logLine = Format(_logCounter, ResourceStrings.GetString(307)) & Format(_lastCaptureTime, ResourceStrings.GetString(324)) & ResourceStrings.GetString(365) & _ambientTemperature.ToString() & ResourceStrings.GetString(372)
                         _index = CUShort(ConstantTable.GetInt32(432))
                         Do
-                            logLine = logLine & Format(_temperatures(_index), ResourceStrings.GetString(296)).ToString() & ResourceStrings.GetString(381)
+                            logLine = logLine & Format(_temperatures(_index), ResourceStrings.GetString(296)) & ResourceStrings.GetString(381)
                             _index = CUShort(_index + ConstantTable.GetInt32(436))
                         Loop While _index <= ConstantTable.GetInt32(440)
                         _logCounter += ConstantTable.GetInt32(444)
@@ -152,9 +152,9 @@ Partial Public NotInheritable Class LogViewerForm
                         logLine = String.Empty
                     End If
 
-                    _maxLabel.Text = Format(_temperatures.Max(), ResourceStrings.GetString(384)).ToString()
-                    _avgLabel.Text = Format(_temperatures.Average(), ResourceStrings.GetString(384)).ToString()
-                    _minLabel.Text = Format(_temperatures.Min(), ResourceStrings.GetString(384)).ToString()
+                    _maxLabel.Text = Format(_temperatures.Max(), ResourceStrings.GetString(384))
+                    _avgLabel.Text = Format(_temperatures.Average(), ResourceStrings.GetString(384))
+                    _minLabel.Text = Format(_temperatures.Min(), ResourceStrings.GetString(384))
 
                 Else
                     ' Clearing the input lets the next read start at a fresh frame instead of
