@@ -66,7 +66,7 @@ Partial Public NotInheritable Class LogViewerForm
     End Sub
     Private Sub HandleFormClosing(sender As Object, e As FormClosingEventArgs)
         Try
-            ' The timer is stopped and released only in this mode. In other modes it is left as it
+            ' The timer is stopped and released only while playing. When stopped it is left as it
             ' is.
             If _playing = ConstantTable.GetValue(692) Then
                 _pollTimer.Change(ConstantTable.GetValue(696), ConstantTable.GetValue(700))
